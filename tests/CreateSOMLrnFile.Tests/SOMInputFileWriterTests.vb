@@ -1,11 +1,6 @@
 Public Class SOMInputFileWriterTests
     Inherits TempFolderTest
 
-    ''' <summary>The expected lines, with | for a tab.</summary>
-    Private Shared Function Lines(ParamArray vLines As String()) As String()
-        Return vLines.Select(Function(l) l.Replace("|", vbTab)).ToArray()
-    End Function
-
     <Fact>
     Public Sub WritesHeaderThenRowsWithDecimalPoints()
         Dim vFile As String = Path.Combine(Folder, "out.lrn")

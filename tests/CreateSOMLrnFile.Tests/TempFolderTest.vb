@@ -14,6 +14,11 @@ Public MustInherit Class TempFolderTest
         Return vFile
     End Function
 
+    ''' <summary>Expected file lines, with | for a tab.</summary>
+    Protected Shared Function Lines(ParamArray vLines As String()) As String()
+        Return vLines.Select(Function(l) l.Replace("|", vbTab)).ToArray()
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(Folder, True)
     End Sub
