@@ -20,7 +20,6 @@ Public Class Raster
                                    ByVal vFormat As String, ByVal vColumnCount As Integer, ByVal vRowCount As Integer,
                                    ByVal vCellSizeX As Double, ByVal vCellSizeY As Double,
                                    ByVal aSpatialReference As ISpatialReference)
-        Dim lEnvelope As IEnvelope = Nothing
         Dim lPoint As IPoint = Nothing
         Dim lRasterWorkspace As IRasterWorkspace2 = Nothing
         Dim lRasterDataset As IRasterDataset = Nothing
@@ -49,7 +48,6 @@ Public Class Raster
             lRasterDataset = Nothing
             lRasterWorkspace = Nothing
 
-            ComReleaser.ReleaseCOMObject(lEnvelope)
             ComReleaser.ReleaseCOMObject(lPoint)
 
         End Try
