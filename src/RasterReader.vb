@@ -257,7 +257,6 @@ Public Class RasterReader
 
         Catch ex As Exception
             Throw ex
-        Finally
         End Try
     End Function
 

@@ -146,7 +146,7 @@ Public Class Workspace
         Try
             If vWorkspaceName.Length = 0 Then Return CheckWorkspaceNameResult.EmptyString
             ' Char.IsNumber is true for any Unicode numeric character, not only 0-9.
-            If Char.IsNumber(CChar(vWorkspaceName.Substring(0, 1))) Then Return CheckWorkspaceNameResult.StartsWithNumber
+            If Char.IsNumber(vWorkspaceName(0)) Then Return CheckWorkspaceNameResult.StartsWithNumber
             ' OK stands for "no spaces". The flag is only combined with the character result
             ' later.
             If vWorkspaceName.Contains(" ") Then vContainsSpaces = CheckWorkspaceNameResult.ContainsSpaces
