@@ -11,18 +11,18 @@ Public Class RasterReaderMultipleWithMask
     ''' line up only when every raster has the mask's dimensions.
     ''' </summary>
     Private mMaskReader As RasterReader
-    Private mRasterReader As List(Of RasterReader)
+    Private mRasterReaders As List(Of RasterReader)
 
     Public Sub New(vMaskFullpath As String, vBandNumber As Integer, vBlockSizeType As RasterReader.BlockSizeType)
         ' Mask-Raster öffnen
         mMaskReader = New RasterReader(vMaskFullpath, vBandNumber, vBlockSizeType)
-        mRasterReader = New List(Of RasterReader)
+        mRasterReaders = New List(Of RasterReader)
     End Sub
 
     Public Sub New(vMaskFullpath As String, vBandNumber As Integer, vPixelBlockSizeX As Integer, vPixelBlockSizeY As Integer)
         ' Mask-Raster öffnen
         mMaskReader = New RasterReader(vMaskFullpath, vBandNumber, vPixelBlockSizeX, vPixelBlockSizeY)
-        mRasterReader = New List(Of RasterReader)
+        mRasterReaders = New List(Of RasterReader)
     End Sub
 
 #Region "IDisposable Support"
@@ -35,11 +35,11 @@ Public Class RasterReaderMultipleWithMask
                 If mMaskReader IsNot Nothing Then
                     mMaskReader.Dispose() : mMaskReader = Nothing
                 End If
-                If mRasterReader IsNot Nothing Then
-                    For i As Integer = 0 To mRasterReader.Count - 1
-                        mRasterReader(i).Dispose() : mRasterReader(i) = Nothing
+                If mRasterReaders IsNot Nothing Then
+                    For i As Integer = 0 To mRasterReaders.Count - 1
+                        mRasterReaders(i).Dispose() : mRasterReaders(i) = Nothing
                     Next
-                    mRasterReader = Nothing
+                    mRasterReaders = Nothing
                 End If
             End If
         End If
@@ -62,7 +62,7 @@ Public Class RasterReaderMultipleWithMask
         ' order.
         Try
             ' Datenquelle hinzufügen:
-            mRasterReader.Add(New RasterReader(vRasterFullpath, vBandNumber, mMaskReader.PixelBlockSizeX, mMaskReader.PixelBlockSizeY))
+            mRasterReaders.Add(New RasterReader(vRasterFullpath, vBandNumber, mMaskReader.PixelBlockSizeX, mMaskReader.PixelBlockSizeY))
         Catch ex As Exception
             Console.WriteLine("SetRaster() error für " & vRasterFullpath)
             Throw ex
@@ -82,13 +82,13 @@ Public Class RasterReaderMultipleWithMask
 
             ' MaskValue ermitteln
             Dim vOK As Boolean = mMaskReader.ReadNextValue(vX, vY, vNextMaskValue)
-            Dim vRV As New List(Of Double)
+            Dim vValues As New List(Of Double)
 
             ' Inputs are read before the end and NoData checks. This keeps them in step with
             ' the mask even for skipped pixels; moving the read below those returns would
             ' shift all later values.
-            For i As Integer = 0 To mRasterReader.Count - 1
-                GetNextValueRaster(mRasterReader(i), vRV)
+            For i As Integer = 0 To mRasterReaders.Count - 1
+                GetNextValueRaster(mRasterReaders(i), vValues)
             Next
 
             If Not vOK Then Return ReadNextValueResult.EndOfFile
@@ -97,7 +97,7 @@ Public Class RasterReaderMultipleWithMask
             ' This is an exact comparison with the mask's NoData value. NoData in input
             ' rasters is passed through unchanged.
             If vNextMaskValue = mMaskReader.NoDataValue Then Return ReadNextValueResult.IsNodata
-            vNextValue = vRV
+            vNextValue = vValues
             Return ReadNextValueResult.OK
 
         Catch ex As Exception

@@ -62,19 +62,19 @@ Public Class SOMInputFileWriter
 #End Region
 
     Public Sub Write(vX As Integer, vY As Integer, vZ As Integer, vValue As List(Of Double))
-        Dim vRez As String
+        Dim vLine As String
         Try
             ' The row is ID, X, Y, Z, then one value per input raster. IDs start at 0 and
             ' count up per row.
-            vRez = mCounterID.ToString & vbTab & vX.ToString & vbTab & vY.ToString & vbTab & vZ.ToString
+            vLine = mCounterID.ToString & vbTab & vX.ToString & vbTab & vY.ToString & vbTab & vZ.ToString
             mCounterID += 1
             For i As Integer = 0 To vValue.Count - 1
                 ' Decimal commas become points regardless of culture, so 1,5 is written as
                 ' 1.5.
-                vRez &= vbTab & vValue(i).ToString().Replace(",", ".")
+                vLine &= vbTab & vValue(i).ToString().Replace(",", ".")
             Next
             mFlushCounter += 1
-            mStreamWriter.WriteLine(vRez)
+            mStreamWriter.WriteLine(vLine)
             ' Output is flushed every mFlushLength rows; a value of 1 or less flushes every
             ' row. Rows still buffered are written when Close runs in Dispose.
             If mFlushCounter >= mFlushLength Then
@@ -88,27 +88,27 @@ Public Class SOMInputFileWriter
 
     Private Sub WriteHeader(vPixelCount As Integer, vMIDCount As Integer, aInputRasters As List(Of String))
         Try
-            Dim vRez As String
+            Dim vLine As String
 
-            vRez = "%" & vPixelCount.ToString
-            mStreamWriter.WriteLine(vRez)
-            vRez = "%" & (vMIDCount + 4).ToString
-            mStreamWriter.WriteLine(vRez)
+            vLine = "%" & vPixelCount.ToString
+            mStreamWriter.WriteLine(vLine)
+            vLine = "%" & (vMIDCount + 4).ToString
+            mStreamWriter.WriteLine(vLine)
             ' There is one code per column: 9 for ID, 0 for X, Y and Z, and 1 for each raster
             ' value.
-            vRez = "%" & vbTab & "9" & vbTab & "0" & vbTab & "0" & vbTab & "0"
+            vLine = "%" & vbTab & "9" & vbTab & "0" & vbTab & "0" & vbTab & "0"
             For i As Integer = 1 To vMIDCount
-                vRez = vRez & vbTab & "1"
+                vLine = vLine & vbTab & "1"
             Next
-            mStreamWriter.WriteLine(vRez)
-            vRez = "ID" & vbTab & "X" & vbTab & "Y" & vbTab & "Z"
+            mStreamWriter.WriteLine(vLine)
+            vLine = "ID" & vbTab & "X" & vbTab & "Y" & vbTab & "Z"
             For i As Integer = 1 To vMIDCount
                 ' The 1-based index is appended, so rasters with equal file names still get
                 ' distinct columns; a.tif as the third raster becomes a.tif3. aInputRasters
                 ' needs at least vMIDCount entries.
-                vRez = vRez & vbTab & GetFileName(aInputRasters(i - 1)) & i.ToString()
+                vLine = vLine & vbTab & GetFileName(aInputRasters(i - 1)) & i.ToString()
             Next
-            mStreamWriter.WriteLine(vRez)
+            mStreamWriter.WriteLine(vLine)
             mStreamWriter.Flush()
 
         Catch ex As Exception
