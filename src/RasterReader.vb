@@ -4,14 +4,12 @@ Imports ESRI.ArcGIS.Geodatabase
 ''' <summary>
 ''' RasterReader
 ''' Einlesen eines Rasters
+''' Reads one band of one raster pixel by pixel through a raster cursor. Blocks are walked
+''' in cursor order, and within a block column by column, then row by row.
 ''' </summary>
 Public Class RasterReader
     Implements IDisposable
 
-    ''' <summary>
-    ''' Reads one band of one raster pixel by pixel through a raster cursor. Blocks are walked
-    ''' in cursor order, and within a block column by column, then row by row.
-    ''' </summary>
     Private mRaster As IRaster
     Private mBandNumber As Integer
     Private mNoDataValue As Double

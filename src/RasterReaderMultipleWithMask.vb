@@ -1,15 +1,13 @@
 ''' <summary>
 ''' RasterReaderMultipleWithMask
 ''' Einlesen mehrerer Raster in eine Kachel
+''' The mask reader drives the iteration, and every input reader advances by exactly one
+''' pixel per mask pixel. Input positions are never compared with mask positions, so values
+''' line up only when every raster has the mask's dimensions.
 ''' </summary>
 Public Class RasterReaderMultipleWithMask
     Implements IDisposable
 
-    ''' <summary>
-    ''' The mask reader drives the iteration, and every input reader advances by exactly one
-    ''' pixel per mask pixel. Input positions are never compared with mask positions, so values
-    ''' line up only when every raster has the mask's dimensions.
-    ''' </summary>
     Private mMaskReader As RasterReader
     Private mRasterReaders As List(Of RasterReader)
 
